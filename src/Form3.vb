@@ -176,6 +176,11 @@ Public Class ViewerForm
     Private Sub Panel_MouseDown(sender As Object, e As MouseEventArgs)
         ' Closing disposes the form, and Form1 checks IsDisposed before reusing it.
         If e.Button = MouseButtons.Left Then Me.Close()
+        ' A right press starts the drag. The panel fills the form, so the press point is the form's.
+        If e.Button = MouseButtons.Right Then
+            drag = True
+            dragStart = e.Location
+        End If
     End Sub
 End Class
 

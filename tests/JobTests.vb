@@ -147,4 +147,20 @@ Public Class JobTests
         Assert.NotSame(first, Viewer())
         Assert.True(Viewer().Visible)
     End Sub
+
+    <Fact>
+    Public Sub J7_RightDragMovesViewerUntilRelease()
+        Drop(form.PictureBox1, ImageFile(Color.Red, 50, 50))
+        Dim panel As BufferedPanel = Viewer().Controls.OfType(Of BufferedPanel)().Single()
+
+        Raise(panel, "MouseDown", New MouseEventArgs(MouseButtons.Right, 1, 100, 100, 0))
+        Cursor.Position = New Point(150, 130)
+        Raise(panel, "MouseMove", New MouseEventArgs(MouseButtons.Right, 0, 50, 30, 0))
+        Assert.Equal(New Point(50, 30), Viewer().Location)
+
+        Raise(panel, "MouseUp", New MouseEventArgs(MouseButtons.Right, 1, 50, 30, 0))
+        Cursor.Position = New Point(300, 300)
+        Raise(panel, "MouseMove", New MouseEventArgs(MouseButtons.None, 0, 250, 270, 0))
+        Assert.Equal(New Point(50, 30), Viewer().Location)
+    End Sub
 End Class
