@@ -1,4 +1,3 @@
-Imports System.IO
 Imports System.Reflection
 Imports System.Text.RegularExpressions
 Imports DropViewer
