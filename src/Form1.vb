@@ -95,9 +95,17 @@ Public Class Form1
     End Sub
 
     Private Sub HandleImageDrop(imagePath As String)
-        ' Image.FromFile throws for a file it cannot read as an image. This happens before the
-        ' viewer is created or touched.
-        PictureBox1.Image = Image.FromFile(imagePath)
+        ' A file that Image.FromFile cannot read as an image, or a folder, is ignored before the
+        ' viewer is created or touched. The image it replaces is disposed, which releases its file.
+        Dim previousImage As Image = PictureBox1.Image
+        Try
+            PictureBox1.Image = Image.FromFile(imagePath)
+        Catch ex As OutOfMemoryException
+            Return
+        Catch ex As FileNotFoundException
+            Return
+        End Try
+        previousImage?.Dispose()
 
         ' The screen and DPI are looked up again on each drop, so changes since start-up are
         ' reflected.

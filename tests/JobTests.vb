@@ -95,6 +95,10 @@ Public Class JobTests
         Dim refused As DragEventArgs = Drag("text", DataFormats.Text)
         Raise(form.PictureBox1, "DragEnter", refused)
         Assert.Equal(DragDropEffects.None, refused.Effect)
+        ' A file that is not an image, or a folder, is ignored.
+        Drop(form.PictureBox1, IO.Path.GetTempFileName())
+        Drop(form.PictureBox1, IO.Path.GetTempPath())
+        Assert.Null(Viewer())
 
         Drop(form.PictureBox1, ImageFile(Color.Red, 200, 50), ImageFile(Color.Blue, 50, 50))
 
