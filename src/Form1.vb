@@ -122,8 +122,8 @@ Public Class Form1
 
         Dim scaleX As Single = dpiX / 96.0F
         Dim scaleY As Single = dpiY / 96.0F
-        Dim physicalW2 As Integer = CInt(bounds.Width * scaleX)
-        Dim physicalH2 As Integer = CInt(bounds.Height * scaleY)
+        Dim physicalW As Integer = CInt(bounds.Width * scaleX)
+        Dim physicalH As Integer = CInt(bounds.Height * scaleY)
 
         ' A left click closes and disposes the viewer, so a new one is built on the next drop.
         If viewer Is Nothing OrElse viewer.IsDisposed Then
@@ -143,7 +143,7 @@ Public Class Form1
         viewer.BringToFront()
 
         TextBox1.Text = $"スクリーン: {bounds.Width}×{bounds.Height}"
-        TextBox2.Text = $"物理サイズ: {physicalW2}×{physicalH2}"
+        TextBox2.Text = $"物理サイズ: {physicalW}×{physicalH}"
         TextBox3.Text = If(targetScreen.Primary, "プライマリ", "セカンダリ")
 
         ' The viewer takes ownership of this bitmap and disposes it on the following load.
