@@ -142,8 +142,8 @@ Public Class ViewerForm
 
     ' 与えられた画像を、container（クライアント領域）内にアスペクト比を維持して配置する矩形を計算する
     Private Function GetZoomRect(img As Image, container As Rectangle) As Rectangle
-        Dim imgRatio As Double = CDbl(img.Width) / CDbl(img.Height)
-        Dim containerRatio As Double = CDbl(container.Width) / CDbl(container.Height)
+        Dim imgRatio As Double = img.Width / img.Height
+        Dim containerRatio As Double = container.Width / container.Height
         Dim drawWidth As Integer, drawHeight As Integer
         ' A wider image fills the width and a taller one fills the height. Equal ratios take the
         ' height branch.
