@@ -1,7 +1,6 @@
 Imports System.IO
 Imports System.Runtime.InteropServices
 Imports System.Drawing.Drawing2D
-Imports System.Drawing.Imaging
 
 Public Class Form1
     Private viewer As ViewerForm ' ビュワーフォーム
@@ -27,7 +26,7 @@ Public Class Form1
         ' not exist is ignored.
         If args.Length > 1 Then
             Dim imgPath As String = args(1)
-            If System.IO.File.Exists(imgPath) Then
+            If File.Exists(imgPath) Then
                 HandleImageDrop(imgPath)
             End If
         End If
@@ -161,8 +160,8 @@ Public Class Form1
             Dim newH As Integer = CInt(original.Height * ratio)
             Dim resized As New Bitmap(newW, newH)
             Using g As Graphics = Graphics.FromImage(resized)
-                g.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
-                g.SmoothingMode = Drawing2D.SmoothingMode.HighQuality
+                g.InterpolationMode = InterpolationMode.HighQualityBicubic
+                g.SmoothingMode = SmoothingMode.HighQuality
                 ' The bitmap is exactly newW×newH, so black shows only behind transparent source
                 ' pixels.
                 g.Clear(Color.Black)

@@ -116,8 +116,8 @@ Public Class ViewerForm
     ' 描画はパネルの Paint イベントで実行（背景は不要に）
     Private Sub FadePanel_Paint(sender As Object, e As PaintEventArgs)
         e.Graphics.SmoothingMode = SmoothingMode.HighQuality
-        e.Graphics.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
-        e.Graphics.PixelOffsetMode = Drawing2D.PixelOffsetMode.HighQuality
+        e.Graphics.InterpolationMode = InterpolationMode.HighQualityBicubic
+        e.Graphics.PixelOffsetMode = PixelOffsetMode.HighQuality
 
         ' 旧画像（あれば）を (1 - fadeOpacity) で描画
         If fadeOldBitmap IsNot Nothing Then
